@@ -49,15 +49,15 @@ Partial Public Class SubSonicAddIn
     ''' Each click handler passes the current selection with exactly one GenerationKinds value.
     ''' </summary>
     Private Sub OnGenerateFromSelection(ByVal CommandBarControl As Object, ByRef Handled As Boolean, ByRef CancelDefault As Boolean)
-        SubSonicEnvDTE.Create(_applicationObject.SelectedItems, GenerationKinds.ModelFromSelection)
+        SubSonicEnvDTE.Create(_applicationObject.SelectedItems, GenerationKinds.FromSelection)
     End Sub
 
     Private Sub OnGenerateMultipleFile(ByVal CommandBarControl As Object, ByRef Handled As Boolean, ByRef CancelDefault As Boolean)
-        SubSonicEnvDTE.Create(_applicationObject.SelectedItems, GenerationKinds.MultipleFileModel)
+        SubSonicEnvDTE.Create(_applicationObject.SelectedItems, GenerationKinds.MultipleFiles)
     End Sub
 
     Private Sub OnGenerateSingleFile(ByVal CommandBarControl As Object, ByRef Handled As Boolean, ByRef CancelDefault As Boolean)
-        SubSonicEnvDTE.Create(_applicationObject.SelectedItems, GenerationKinds.SingleFileModel)
+        SubSonicEnvDTE.Create(_applicationObject.SelectedItems, GenerationKinds.SingleFile)
     End Sub
 
 #End Region
@@ -78,12 +78,12 @@ Partial Public Class SubSonicAddIn
     ''' Project and Web Project Folder menus get no single-file command. Load and unload both walk
     ''' this array, so an entry added here is also removed.
     ''' </summary>
-    Private _popups As PopupInfo() = {New PopupInfo("Project", GenerationKinds.ModelFromSelection Or GenerationKinds.MultipleFileModel), _
-                                      New PopupInfo("Folder", GenerationKinds.ModelFromSelection Or GenerationKinds.MultipleFileModel Or GenerationKinds.SingleFileModel), _
-                                      New PopupInfo("Item", GenerationKinds.ModelFromSelection Or GenerationKinds.MultipleFileModel Or GenerationKinds.SingleFileModel), _
-                                      New PopupInfo("Web Project Folder", GenerationKinds.ModelFromSelection Or GenerationKinds.MultipleFileModel), _
-                                      New PopupInfo("Web Folder", GenerationKinds.ModelFromSelection Or GenerationKinds.MultipleFileModel Or GenerationKinds.SingleFileModel), _
-                                      New PopupInfo("Web Item", GenerationKinds.ModelFromSelection Or GenerationKinds.MultipleFileModel Or GenerationKinds.SingleFileModel)}
+    Private _popups As PopupInfo() = {New PopupInfo("Project", GenerationKinds.FromSelection Or GenerationKinds.MultipleFiles), _
+                                      New PopupInfo("Folder", GenerationKinds.FromSelection Or GenerationKinds.MultipleFiles Or GenerationKinds.SingleFile), _
+                                      New PopupInfo("Item", GenerationKinds.FromSelection Or GenerationKinds.MultipleFiles Or GenerationKinds.SingleFile), _
+                                      New PopupInfo("Web Project Folder", GenerationKinds.FromSelection Or GenerationKinds.MultipleFiles), _
+                                      New PopupInfo("Web Folder", GenerationKinds.FromSelection Or GenerationKinds.MultipleFiles Or GenerationKinds.SingleFile), _
+                                      New PopupInfo("Web Item", GenerationKinds.FromSelection Or GenerationKinds.MultipleFiles Or GenerationKinds.SingleFile)}
     ''' <summary>
     ''' Holds the CommandBarEvents objects for the life of the menus; without a reference to them,
     ''' the click events can stop firing.
