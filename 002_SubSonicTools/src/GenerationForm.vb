@@ -23,27 +23,24 @@ Public Class GenerationForm
 
     Public Sub New(ByVal host As SubSonicHost)
         Text = "SubSonic - Generate from selection"
-        AutoSize = True
-        AutoSizeMode = AutoSizeMode.GrowAndShrink
         FormBorderStyle = FormBorderStyle.FixedDialog
         MaximizeBox = False
         MinimizeBox = False
         StartPosition = FormStartPosition.CenterScreen
-        Dim layout As New FlowLayoutPanel() With {.FlowDirection = FlowDirection.TopDown, .AutoSize = True}
+        Dim top As Integer = 8
+        Dim width As Integer = 180
 
         For Each providerName As String In host.SubSonic.ProviderNames
-            Dim generate As New CheckBox() With {.Text = "Generate", .AutoSize = True}
-            Dim tables As SelectBox = NewSelectBox("Tables", host.SubSonic.GetTables(providerName), generate)
-            Dim views As SelectBox = NewSelectBox("Views", host.SubSonic.GetViews(providerName), generate)
-            Dim sps As SelectBox = NewSelectBox("Stored Procedures", host.SubSonic.GetStoredProcedures(providerName), generate)
-            Dim addDependencies As New CheckBox() With {.Text = "Add dependencies", .AutoSize = True}
-            Dim panel As New FlowLayoutPanel() With {.AutoSize = True, .Dock = DockStyle.Fill}
-            panel.Controls.AddRange(New Control() {generate, tables, views, sps, addDependencies})
-            panel.SetFlowBreak(generate, True)
-            panel.SetFlowBreak(sps, True)
-            Dim group As New GroupBox() With {.Name = providerName, .Text = providerName, .AutoSize = True}
-            group.Controls.Add(panel)
-            layout.Controls.Add(group)
+            Dim generate As New CheckBox() With {.Text = "Generate", .Location = New Point(10, 20), .AutoSize = True}
+            Dim tables As SelectBox = NewSelectBox("Tables", host.SubSonic.GetTables(providerName), generate, 10)
+            Dim views As SelectBox = NewSelectBox("Views", host.SubSonic.GetViews(providerName), generate, tables.Right + 6)
+            Dim sps As SelectBox = NewSelectBox("Stored Procedures", host.SubSonic.GetStoredProcedures(providerName), generate, views.Right + 6)
+            Dim addDependencies As New CheckBox() With {.Text = "Add dependencies", .Location = New Point(10, tables.Bottom + 6), .AutoSize = True}
+            Dim group As New GroupBox() With {.Name = providerName, .Text = providerName, .Location = New Point(8, top), .Size = New Size(sps.Right + 10, addDependencies.Bottom + 10)}
+            group.Controls.AddRange(New Control() {generate, tables, views, sps, addDependencies})
+            Controls.Add(group)
+            top = group.Bottom + 8
+            width = Math.Max(width, group.Right)
 
             Dim data As New ProviderData()
             _providerData.Add(providerName, data)
@@ -56,16 +53,14 @@ Public Class GenerationForm
                                 End Sub)
         Next
 
-        Dim generateButton As New Button() With {.Text = "Generate"}
-        Dim cancelButton As New Button() With {.Text = "Cancel"}
+        Dim generateButton As New Button() With {.Text = "Generate", .Location = New Point(width - 166, top)}
+        Dim cancelButton As New Button() With {.Text = "Cancel", .Location = New Point(width - 75, top)}
         AddHandler generateButton.Click, AddressOf GenerateButton_Click
         AddHandler cancelButton.Click, Sub() Close()
-        Dim buttons As New FlowLayoutPanel() With {.AutoSize = True}
-        buttons.Controls.AddRange(New Control() {generateButton, cancelButton})
-        layout.Controls.Add(buttons)
-        Controls.Add(layout)
+        Controls.AddRange(New Control() {generateButton, cancelButton})
         AcceptButton = generateButton
         Me.CancelButton = cancelButton
+        ClientSize = New Size(width + 8, cancelButton.Bottom + 8)
     End Sub
 
     ''' <summary>
@@ -86,8 +81,8 @@ Public Class GenerationForm
         End Get
     End Property
 
-    Private Shared Function NewSelectBox(ByVal title As String, ByVal items As String(), ByVal generate As CheckBox) As SelectBox
-        Dim box As New SelectBox() With {.Name = title, .Title = title}
+    Private Shared Function NewSelectBox(ByVal title As String, ByVal items As String(), ByVal generate As CheckBox, ByVal left As Integer) As SelectBox
+        Dim box As New SelectBox() With {.Name = title, .Title = title, .AutoSize = False, .Location = New Point(left, 45)}
         box.InitCheckListBox(items, Nothing)
         AddHandler box.Activated, Sub() generate.Checked = True
         Return box

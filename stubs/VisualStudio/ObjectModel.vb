@@ -384,20 +384,16 @@ End Class
 Public Class SelectedItem
     Inherits Standing
 
-    Public Sub New(ByVal project As Project, ByVal projectItem As ProjectItem)
+    Public Sub New(ByVal project As Project, ByVal projectItem As ProjectItem, ByVal name As String)
         MyBase.New(GetType(EnvDTE.SelectedItem))
         Me.Project = project
         Me.ProjectItem = projectItem
+        Me.Name = name
     End Sub
 
     Public ReadOnly Property Project() As Project
     Public ReadOnly Property ProjectItem() As ProjectItem
-
     Public ReadOnly Property Name() As String
-        Get
-            Return If(Project Is Nothing, ProjectItem.Name, Project.Name)
-        End Get
-    End Property
 End Class
 
 

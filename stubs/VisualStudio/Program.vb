@@ -4,7 +4,8 @@
 ' with an IVsaSite, and reads typed commands from standard input:
 '   list                            the project's items, the context menus and the event handlers
 '   select <item> ...               selects items by their path in the project's folder, the
-'                                   project itself by its file name
+'                                   project itself by its file name; any other name selects a
+'                                   node that is neither, as the solution's is
 '   click <menu>/<popup>/<command>  clicks a context-menu command
 '   macro <name>                    runs a macro of the macro project
 '   rename <item> <new name>        renames an item
@@ -20,6 +21,7 @@ Public Module Program
     Public Ide As Dte
     Private ReadOnly _addIns As New List(Of IDTExtensibility2)()
     Private ReadOnly _shownDialogs As New HashSet(Of Form)()
+    Private ReadOnly _input As New Concurrent.BlockingCollection(Of String)()
 
     <STAThread()>
     Public Sub Main(ByVal args As String())
@@ -47,14 +49,22 @@ Public Module Program
         Dim dialogs As New Windows.Forms.Timer() With {.Interval = 50}
         AddHandler dialogs.Tick, AddressOf DriveDialog
         dialogs.Start()
-        Dim line As String = Console.ReadLine()
-        While line IsNot Nothing AndAlso line.Trim() <> "quit"
+        Dim reader As New Thread(Sub()
+                                     Dim read As String = Console.ReadLine()
+                                     While read IsNot Nothing
+                                         _input.Add(read)
+                                         read = Console.ReadLine()
+                                     End While
+                                     _input.CompleteAdding()
+                                 End Sub) With {.IsBackground = True}
+        reader.Start()
+        Dim line As String = Nothing
+        While _input.TryTake(line, Timeout.Infinite) AndAlso line.Trim() <> "quit"
             Try
                 Run(line.Trim())
             Catch ex As Exception
                 Console.WriteLine("error: " & ex.Message)
             End Try
-            line = Console.ReadLine()
         End While
 
         For Each addIn As IDTExtensibility2 In _addIns
@@ -75,9 +85,10 @@ Public Module Program
                 Ide.SelectedItems.List.Clear()
                 For Each name As String In rest.Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)
                     If name = Path.GetFileName(Ide.Project.FullName) Then
-                        Ide.SelectedItems.List.Add(New SelectedItem(Ide.Project, Nothing))
+                        Ide.SelectedItems.List.Add(New SelectedItem(Ide.Project, Nothing, Ide.Project.Name))
                     Else
-                        Ide.SelectedItems.List.Add(New SelectedItem(Nothing, FindItem(name)))
+                        Dim item As ProjectItem = FindItem(name)
+                        Ide.SelectedItems.List.Add(New SelectedItem(Nothing, item, If(item Is Nothing, name, item.Name)))
                     End If
                 Next
                 Ide.Events.SelectionEvents.FireChange()
@@ -114,11 +125,7 @@ Public Module Program
 
     Private Function FindItem(ByVal name As String) As ProjectItem
         Dim fullPath As String = Path.Combine(Path.GetDirectoryName(Ide.Project.FullName), name.TrimEnd("/"c))
-        Dim item As ProjectItem = AllItems(Ide.Project.ProjectItems).FirstOrDefault(Function(i) i.FullPath = fullPath)
-        If item Is Nothing Then
-            Throw New Exception("no item " & name)
-        End If
-        Return item
+        Return AllItems(Ide.Project.ProjectItems).FirstOrDefault(Function(i) i.FullPath = fullPath)
     End Function
 
     Private Sub List()
@@ -148,8 +155,8 @@ Public Module Program
     End Sub
 
     ''' <summary>
-    ''' Runs in the modal loop of an open dialog: prints it when it opens, then acts on one line of
-    ''' the input; at the end of the input the dialog is closed.
+    ''' Runs in the modal loop of an open dialog: prints it when it opens, then acts on the next
+    ''' line of the input, if one came; at the end of the input the dialog is closed.
     ''' </summary>
     Private Sub DriveDialog(ByVal sender As Object, ByVal e As EventArgs)
         Dim dialog As Form = Application.OpenForms.Cast(Of Form)().LastOrDefault(Function(f) f.Visible AndAlso f.Modal)
@@ -159,8 +166,14 @@ Public Module Program
         If _shownDialogs.Add(dialog) Then
             ShowDialog(dialog)
         End If
-        Dim line As String = If(Console.ReadLine(), "close").Trim()
-        Dim words As String() = line.Split(New Char() {" "c}, 2)
+        Dim line As String = Nothing
+        If Not _input.TryTake(line) Then
+            If Not _input.IsCompleted Then
+                Return
+            End If
+            line = "close"
+        End If
+        Dim words As String() = line.Trim().Split(New Char() {" "c}, 2)
         Select Case words(0)
             Case "show"
                 ShowDialog(dialog)
