@@ -76,12 +76,12 @@ Public Class SelectBox
 
 	Public Event Activated As SimpleEvent
 
-	Private Sub _selectAll_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles _selectAll.Click, _selectAll.Click
+	Private Sub _selectAll_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles _selectAll.Click
 		CheckedListBoxSelectAll(_list)
 		InvokeActivated()
 	End Sub
 
-	Private Sub _clearAll_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles _clearAll.Click, _clearAll.Click
+	Private Sub _clearAll_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles _clearAll.Click
 		CheckedListBoxClearAll(_list)
 		InvokeActivated()
 	End Sub
