@@ -6,9 +6,6 @@ Option Infer Off
 
 #End Region
 
-Imports Microsoft.VisualStudio.CommandBars
-Imports System.Collections.Generic
-
 Partial Public Class SubSonicAddIn
 
 #Region " Popups "

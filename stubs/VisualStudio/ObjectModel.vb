@@ -1,8 +1,6 @@
 ' Part of the Visual Studio stand-in (see Program.vb): the IDE's objects, each with just the members
 ' that the add-in and the macros call. A project is read from disk: its files and folders are its
 ' items, and files named "<stem>.*" beside a "<stem>.abp" are nested under it.
-Imports Microsoft.VisualStudio.CommandBars
-
 Public Class Dte
     Inherits Standing
 

@@ -15,8 +15,6 @@
 ' A dialog is printed when it opens, and while it is open each line acts on it: "click <path>"
 ' clicks a button, check box or list item by its path as printed, "show" prints it again and
 ' "close" closes it.
-Imports Extensibility
-
 Public Module Program
     Public Ide As Dte
     Private ReadOnly _addIns As New List(Of IDTExtensibility2)()

@@ -1,10 +1,6 @@
 ' Part of the Visual Studio stand-in (see Program.vb): how its plain objects pass for the IDE's
 ' interop interfaces. Mono has no COM, so a RealProxy hands each call to the object's member of the
 ' same name.
-Imports System.Runtime.Remoting
-Imports System.Runtime.Remoting.Messaging
-Imports System.Runtime.Remoting.Proxies
-
 ''' <summary>
 ''' An object of the stand-in IDE; its Proxy passes for the interfaces it was made with.
 ''' </summary>

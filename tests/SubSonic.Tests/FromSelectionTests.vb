@@ -1,5 +1,3 @@
-Imports SubSonic.Tools.Controls
-
 ''' <summary>
 ''' Jobs 4 and 9: GenerationForm and its SelectBoxes.
 ''' </summary>
