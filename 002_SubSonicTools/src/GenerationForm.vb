@@ -27,8 +27,8 @@ Public Class GenerationForm
         MaximizeBox = False
         MinimizeBox = False
         StartPosition = FormStartPosition.CenterScreen
-        Dim top As Integer = 8
-        Dim width As Integer = 180
+        Dim groupTop As Integer = 8
+        Dim right As Integer = 180
 
         For Each providerName As String In host.SubSonic.ProviderNames
             Dim generate As New CheckBox() With {.Text = "Generate", .Location = New Point(10, 20), .AutoSize = True}
@@ -36,11 +36,11 @@ Public Class GenerationForm
             Dim views As SelectBox = NewSelectBox("Views", host.SubSonic.GetViews(providerName), generate, tables.Right + 6)
             Dim sps As SelectBox = NewSelectBox("Stored Procedures", host.SubSonic.GetStoredProcedures(providerName), generate, views.Right + 6)
             Dim addDependencies As New CheckBox() With {.Text = "Add dependencies", .Location = New Point(10, tables.Bottom + 6), .AutoSize = True}
-            Dim group As New GroupBox() With {.Name = providerName, .Text = providerName, .Location = New Point(8, top), .Size = New Size(sps.Right + 10, addDependencies.Bottom + 10)}
+            Dim group As New GroupBox() With {.Name = providerName, .Text = providerName, .Location = New Point(8, groupTop), .Size = New Size(sps.Right + 10, addDependencies.Bottom + 10)}
             group.Controls.AddRange(New Control() {generate, tables, views, sps, addDependencies})
             Controls.Add(group)
-            top = group.Bottom + 8
-            width = Math.Max(width, group.Right)
+            groupTop = group.Bottom + 8
+            right = Math.Max(right, group.Right)
 
             Dim data As New ProviderData()
             _providerData.Add(providerName, data)
@@ -53,14 +53,14 @@ Public Class GenerationForm
                                 End Sub)
         Next
 
-        Dim generateButton As New Button() With {.Text = "Generate", .Location = New Point(width - 166, top)}
-        Dim cancelButton As New Button() With {.Text = "Cancel", .Location = New Point(width - 75, top)}
+        Dim generateButton As New Button() With {.Text = "Generate", .Location = New Point(right - 166, groupTop)}
+        Dim cancelButton As New Button() With {.Text = "Cancel", .Location = New Point(right - 75, groupTop)}
         AddHandler generateButton.Click, AddressOf GenerateButton_Click
         AddHandler cancelButton.Click, Sub() Close()
         Controls.AddRange(New Control() {generateButton, cancelButton})
         AcceptButton = generateButton
         Me.CancelButton = cancelButton
-        ClientSize = New Size(width + 8, cancelButton.Bottom + 8)
+        ClientSize = New Size(right + 8, cancelButton.Bottom + 8)
     End Sub
 
     ''' <summary>

@@ -162,7 +162,7 @@ Public Module Program
             Return
         End If
         If _shownDialogs.Add(dialog) Then
-            ShowDialog(dialog)
+            Describe(dialog)
         End If
         Dim line As String = Nothing
         If Not _input.TryTake(line) Then
@@ -174,7 +174,7 @@ Public Module Program
         Dim words As String() = line.Trim().Split(New Char() {" "c}, 2)
         Select Case words(0)
             Case "show"
-                ShowDialog(dialog)
+                Describe(dialog)
             Case "close"
                 dialog.Close()
             Case "click"
@@ -193,7 +193,7 @@ Public Module Program
     ''' A message box's caption and text (Mono keeps the text in a field), or a form's title, then
     ''' what can be clicked on it.
     ''' </summary>
-    Private Sub ShowDialog(ByVal dialog As Form)
+    Private Sub Describe(ByVal dialog As Form)
         Dim text As FieldInfo = dialog.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
         Console.WriteLine("dialog " & dialog.Text & If(text Is Nothing, "", ": " & CStr(text.GetValue(dialog))))
         For Each target As Tuple(Of String, String, Action) In Targets(dialog, "")
@@ -215,16 +215,11 @@ Public Module Program
                 Dim list As CheckedListBox = CType(control, CheckedListBox)
                 For i As Integer = 0 To list.Items.Count - 1
                     Dim index As Integer = i
-                    Yield Tuple.Create(prefix & list.Items(i).ToString(), If(list.GetItemChecked(i), " [x]", " [ ]") & state, CType(Sub()
-                                                                                                                                   If list.Enabled Then
-                                                                                                                                       list.SelectedIndex = index
-                                                                                                                                       list.SetItemChecked(index, Not list.GetItemChecked(index))
-                                                                                                                                   End If
-                                                                                                                               End Sub, Action))
+                    Yield Tuple.Create(prefix & list.Items(i).ToString(), If(list.GetItemChecked(i), " [x]", " [ ]") & state, CType(Sub() ClickItem(list, index), Action))
                 Next
             ElseIf TypeOf control Is CheckBox Then
                 Dim box As CheckBox = CType(control, CheckBox)
-                Yield Tuple.Create(prefix & box.Text, If(box.Checked, " [x]", " [ ]") & state, CType(Sub() box.Checked = box.Enabled Xor box.Checked, Action))
+                Yield Tuple.Create(prefix & box.Text, If(box.Checked, " [x]", " [ ]") & state, CType(Sub() If box.Enabled Then box.Checked = Not box.Checked, Action))
             ElseIf TypeOf control Is Button Then
                 Yield Tuple.Create(prefix & control.Text, state, CType(Sub() CType(control, Button).PerformClick(), Action))
             Else
@@ -234,6 +229,16 @@ Public Module Program
             End If
         Next
     End Function
+
+    ''' <summary>
+    ''' As a click on a list item: it is selected and its check turns over.
+    ''' </summary>
+    Private Sub ClickItem(ByVal list As CheckedListBox, ByVal index As Integer)
+        If list.Enabled Then
+            list.SelectedIndex = index
+            list.SetItemChecked(index, Not list.GetItemChecked(index))
+        End If
+    End Sub
 End Module
 
 
