@@ -207,6 +207,9 @@ Public Class Project
         End Get
     End Property
 
+    ''' <summary>
+    ''' The project file's extension stands for the project's kind.
+    ''' </summary>
     Public ReadOnly Property Kind() As String
         Get
             Return Path.GetExtension(FullName)
