@@ -88,10 +88,11 @@ Public Class DalGenerator
     ''' by foreign key.
     ''' </summary>
     Private Function GetClasses(ByVal providerName As String, ByVal tables As String(), ByVal views As String(), ByVal sps As String(), ByVal addDependencies As Boolean) As Dictionary(Of String, CodeTypeDeclaration)
-        Dim chosenTables As List(Of String) = Choose(GetTables(providerName), tables)
+        Dim allTables As String() = GetTables(providerName)
+        Dim chosenTables As List(Of String) = Choose(allTables, tables)
         If addDependencies AndAlso chosenTables.Count > 0 Then
             Dim referenced As List(Of String) = Query(providerName, "SELECT DISTINCT ccu.table_name FROM information_schema.table_constraints tc JOIN information_schema.constraint_column_usage ccu ON ccu.constraint_schema = tc.constraint_schema AND ccu.constraint_name = tc.constraint_name WHERE tc.constraint_type = 'FOREIGN KEY' AND tc.table_schema = current_schema() AND tc.table_name = ANY(@name)", chosenTables.ToArray())
-            chosenTables = Choose(GetTables(providerName), chosenTables.Union(referenced).ToArray())
+            chosenTables = Choose(allTables, chosenTables.Union(referenced).ToArray())
         End If
 
         Dim classes As New Dictionary(Of String, CodeTypeDeclaration)()
