@@ -141,14 +141,11 @@ Public Class CommandBarControls
     End Function
 
     ''' <summary>
-    ''' By caption, or by position from 1.
+    ''' By caption, the only way the add-in asks.
     ''' </summary>
     Public ReadOnly Property Item(ByVal index As Object) As CommandBarControl
         Get
-            If TypeOf index Is String Then
-                Return List.First(Function(c) c.Caption = CStr(index))
-            End If
-            Return List(CInt(index) - 1)
+            Return List.First(Function(c) c.Caption = CStr(index))
         End Get
     End Property
 End Class
