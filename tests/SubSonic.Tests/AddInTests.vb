@@ -1,5 +1,5 @@
 ''' <summary>
-''' Job 1: the add-in's context-menu commands come with OnConnection and go with OnDisconnection.
+''' The add-in's context-menu commands come with OnConnection and go with OnDisconnection.
 ''' </summary>
 Public Class AddInTests
     <Fact>

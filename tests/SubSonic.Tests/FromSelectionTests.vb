@@ -1,5 +1,5 @@
 ''' <summary>
-''' Jobs 4 and 9: GenerationForm and its SelectBoxes.
+''' GenerationForm and its SelectBoxes.
 ''' </summary>
 Public Class FromSelectionTests
     <Fact>

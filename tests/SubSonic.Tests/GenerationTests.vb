@@ -1,5 +1,5 @@
 ''' <summary>
-''' Jobs 2, 3 and 8: single and multiple files, and the error paths of generation.
+''' Single and multiple files, and the error paths of generation.
 ''' </summary>
 Public Class GenerationTests
     <Fact>

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Jobs 5, 6 and 7: the macro host, and the events that rename and regenerate.
+''' The macro host, and the events that rename and regenerate.
 ''' </summary>
 Public Class MacroTests
     <Fact>
