@@ -53,9 +53,9 @@ Public Module SubSonicEnvDTE
         End If
 
 
-        ' A project item counts as a SubSonic file only if its kind matches this constant and
-        ' its extension is exactly ".abp".
-        Return ((itemInfo.Kind = "{6BB5F8EE-4483-11D3-8BCF-00C04F8EC28C}") And _
+        ' A project item counts as a SubSonic file only if it is a physical file and its
+        ' extension is exactly ".abp".
+        Return ((itemInfo.Kind = EnvDTE.Constants.vsProjectItemKindPhysicalFile) And _
         (Path.GetExtension(itemInfo.FileName) = ".abp"))
     End Function
 
@@ -122,7 +122,7 @@ Public Module SubSonicEnvDTE
             Return projectItem.ProjectItems.Count
 
 
-        ElseIf ((projectItem.Kind = "{6BB5F8EF-4483-11D3-8BCF-00C04F8EC28C}") Or (projectItem.ProjectItems Is Nothing)) Then
+        ElseIf ((projectItem.Kind = EnvDTE.Constants.vsProjectItemKindPhysicalFolder) Or (projectItem.ProjectItems Is Nothing)) Then
             Dim projectItemsCollection As ProjectItems = Nothing
             ' An item without children is matched against its siblings through Collection;
             ' otherwise its own children are searched.
@@ -190,7 +190,7 @@ Public Module SubSonicEnvDTE
                 result.Add(item)
             Next
 
-        ElseIf ((projectItem.Kind = "{6BB5F8EF-4483-11D3-8BCF-00C04F8EC28C}") Or (projectItem.ProjectItems Is Nothing)) Then
+        ElseIf ((projectItem.Kind = EnvDTE.Constants.vsProjectItemKindPhysicalFolder) Or (projectItem.ProjectItems Is Nothing)) Then
             Dim projectItemsCollection As ProjectItems = Nothing
             If (projectItem.ProjectItems Is Nothing) Then
                 projectItemsCollection = projectItem.Collection
@@ -294,17 +294,17 @@ Public Module SubSonicEnvDTE
     ''' <param name="project">The project.</param>
     ''' <returns><see cref="LanguageType"/></returns>
     Private Function GetProjectLanguageType(ByVal project As Project) As LanguageType
-        ' Only the two language GUIDs below are accepted. Any other project language throws,
+        ' Only the two languages below are accepted. Any other project language throws,
         ' so generation works for C# and VB projects only.
         Dim language As String = project.CodeModel.Language
 
 
         Select Case (language)
-            Case "{B5E9BD34-6D3E-4B5D-925E-8A43B79820B4}"
+            Case CodeModelLanguageConstants.vsCMLanguageCSharp
                 Return LanguageType.CSharp
 
 
-            Case "{B5E9BD33-6D3E-4B5D-925E-8A43B79820B4}"
+            Case CodeModelLanguageConstants.vsCMLanguageVB
                 Return LanguageType.VB
         End Select
 
@@ -325,11 +325,11 @@ Public Module SubSonicEnvDTE
 
 
         Select Case (language)
-            Case "{B5E9BD34-6D3E-4B5D-925E-8A43B79820B4}"
+            Case CodeModelLanguageConstants.vsCMLanguageCSharp
                 Return ".cs"
 
 
-            Case "{B5E9BD33-6D3E-4B5D-925E-8A43B79820B4}"
+            Case CodeModelLanguageConstants.vsCMLanguageVB
                 Return ".vb"
         End Select
 
@@ -477,8 +477,8 @@ Public Module SubSonicEnvDTE
     ''' </summary>
     ''' <param name="itemInfo">The item information.</param>
     Private Sub GenerateFromSelection(ByVal itemInfo As ItemInfo)
-        ' Accepted targets are an .abp file, an item of this kind, or a project.
-        If (IsSubSonicFile(itemInfo) Or (itemInfo.Kind = "{6BB5F8EF-4483-11D3-8BCF-00C04F8EC28C}") Or (TypeOf itemInfo Is ProjectInfo)) Then
+        ' Accepted targets are an .abp file, a folder, or a project.
+        If (IsSubSonicFile(itemInfo) Or (itemInfo.Kind = EnvDTE.Constants.vsProjectItemKindPhysicalFolder) Or (TypeOf itemInfo Is ProjectInfo)) Then
 
 
             Dim host As SubSonicHost = New SubSonicHost(itemInfo.FileName)
@@ -524,7 +524,7 @@ Public Module SubSonicEnvDTE
     ''' </summary>
     ''' <param name="itemInfo">The item information.</param>
     Private Sub GenerateMultipleFiles(ByVal itemInfo As ItemInfo)
-        If (IsSubSonicFile(itemInfo) Or (itemInfo.Kind = "{6BB5F8EF-4483-11D3-8BCF-00C04F8EC28C}") Or (TypeOf itemInfo Is ProjectInfo)) Then
+        If (IsSubSonicFile(itemInfo) Or (itemInfo.Kind = EnvDTE.Constants.vsProjectItemKindPhysicalFolder) Or (TypeOf itemInfo Is ProjectInfo)) Then
             Dim currentCursor As Cursor = Cursor.Current
             Cursor.Current = Cursors.WaitCursor
             Try
@@ -551,7 +551,7 @@ Public Module SubSonicEnvDTE
     ''' </summary>
     ''' <param name="itemInfo">The item information.</param>
     Private Sub GenerateSingleFile(ByVal itemInfo As ItemInfo)
-        If (IsSubSonicFile(itemInfo) Or (itemInfo.Kind = "{6BB5F8EF-4483-11D3-8BCF-00C04F8EC28C}") Or (TypeOf itemInfo Is ProjectInfo)) Then
+        If (IsSubSonicFile(itemInfo) Or (itemInfo.Kind = EnvDTE.Constants.vsProjectItemKindPhysicalFolder) Or (TypeOf itemInfo Is ProjectInfo)) Then
             Dim currentCursor As Cursor = Cursor.Current
             Cursor.Current = Cursors.WaitCursor
             Try

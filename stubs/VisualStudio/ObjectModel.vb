@@ -196,9 +196,9 @@ Public Class Project
         Get
             Select Case Path.GetExtension(FullName)
                 Case ".csproj"
-                    Return New CodeModel("{B5E9BD34-6D3E-4B5D-925E-8A43B79820B4}")
+                    Return New CodeModel(EnvDTE.CodeModelLanguageConstants.vsCMLanguageCSharp)
                 Case ".vbproj"
-                    Return New CodeModel("{B5E9BD33-6D3E-4B5D-925E-8A43B79820B4}")
+                    Return New CodeModel(EnvDTE.CodeModelLanguageConstants.vsCMLanguageVB)
             End Select
             Return New CodeModel(Path.GetExtension(FullName))
         End Get
@@ -320,7 +320,7 @@ Public Class ProjectItem
 
     Public ReadOnly Property Kind() As String
         Get
-            Return If(IsFolder, "{6BB5F8EF-4483-11D3-8BCF-00C04F8EC28C}", "{6BB5F8EE-4483-11D3-8BCF-00C04F8EC28C}")
+            Return If(IsFolder, EnvDTE.Constants.vsProjectItemKindPhysicalFolder, EnvDTE.Constants.vsProjectItemKindPhysicalFile)
         End Get
     End Property
 
