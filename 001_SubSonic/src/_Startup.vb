@@ -41,7 +41,7 @@ Public Class _Startup
         ' While no handle is set, this returns Nothing, so dialogs open without an owner instead
         ' of being parented to a zero window handle.
         If m_Handle.Equals(IntPtr.Zero) Then Return Nothing
-        Return CType(Me, IWin32Window)
+        Return Me
     End Function
 
     Public Function GetWindowTitle() As String Implements IVbHost.GetWindowTitle

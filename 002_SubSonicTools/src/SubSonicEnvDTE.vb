@@ -72,8 +72,7 @@ Public Module SubSonicEnvDTE
 
         ' A document that belongs to no project is never treated as a SubSonic file.
         If (Not (document.ProjectItem) Is Nothing) Then
-            Dim itemInfo As ItemInfo = New ProjectItemInfo(document.ProjectItem)
-            Return IsSubSonicFile(itemInfo)
+            Return IsSubSonicFile(New ProjectItemInfo(document.ProjectItem))
         End If
 
 
@@ -117,8 +116,7 @@ Public Module SubSonicEnvDTE
         End If
 
 
-        Dim itemInfo As ItemInfo = New ProjectItemInfo(projectItem)
-        If (IsSubSonicFile(itemInfo)) Then
+        If (IsSubSonicFile(New ProjectItemInfo(projectItem))) Then
             Return projectItem.ProjectItems.Count
 
 
@@ -183,9 +181,8 @@ Public Module SubSonicEnvDTE
         End If
 
 
-        Dim itemInfo As ItemInfo = New ProjectItemInfo(projectItem)
         Dim result As List(Of ProjectItem) = New List(Of ProjectItem)()
-        If (IsSubSonicFile(itemInfo)) Then
+        If (IsSubSonicFile(New ProjectItemInfo(projectItem))) Then
             For Each item As ProjectItem In projectItem.ProjectItems
                 result.Add(item)
             Next
@@ -200,7 +197,6 @@ Public Module SubSonicEnvDTE
                 projectItemsCollection = projectItem.ProjectItems
             End If
 
-            Dim count As Integer = 0
             Dim fileName As String = Nothing
             If (String.IsNullOrEmpty(oldName)) Then
                 fileName = Path.GetFileNameWithoutExtension(projectItem.Name)
@@ -296,10 +292,7 @@ Public Module SubSonicEnvDTE
     Private Function GetProjectLanguageType(ByVal project As Project) As LanguageType
         ' Only the two languages below are accepted. Any other project language throws,
         ' so generation works for C# and VB projects only.
-        Dim language As String = project.CodeModel.Language
-
-
-        Select Case (language)
+        Select Case (project.CodeModel.Language)
             Case CodeModelLanguageConstants.vsCMLanguageCSharp
                 Return LanguageType.CSharp
 
@@ -321,10 +314,7 @@ Public Module SubSonicEnvDTE
     Private Function GetProjectFileExtension(ByVal project As Project) As String
         ' This must stay in step with GetProjectLanguageType, because the extension chosen
         ' here decides which existing files are matched and which are created.
-        Dim language As String = project.CodeModel.Language
-
-
-        Select Case (language)
+        Select Case (project.CodeModel.Language)
             Case CodeModelLanguageConstants.vsCMLanguageCSharp
                 Return ".cs"
 
@@ -351,8 +341,7 @@ Public Module SubSonicEnvDTE
 
 
             If (IsSubSonicFile(document)) Then
-                Dim itemInfo As ItemInfo = New ProjectItemInfo(document.ProjectItem)
-                Create(itemInfo, generationKind)
+                Create(New ProjectItemInfo(document.ProjectItem), generationKind)
                 Return
             End If
 
@@ -528,12 +517,10 @@ Public Module SubSonicEnvDTE
             Dim currentCursor As Cursor = Cursor.Current
             Cursor.Current = Cursors.WaitCursor
             Try
-                Dim fileName As String = itemInfo.FileName
-                Dim host As SubSonicHost = New SubSonicHost(fileName)
-                Dim units As Dictionary(Of String, System.CodeDom.CodeCompileUnit) = Nothing
+                Dim host As SubSonicHost = New SubSonicHost(itemInfo.FileName)
                 ' Each key of the returned dictionary becomes the file-name suffix after the
                 ' stem (see GenerateDAL).
-                units = host.SubSonic.GenerateMultipleUnits(GetProjectLanguageType(itemInfo.Project))
+                Dim units As Dictionary(Of String, System.CodeDom.CodeCompileUnit) = host.SubSonic.GenerateMultipleUnits(GetProjectLanguageType(itemInfo.Project))
                 GenerateDAL(itemInfo, units, Nothing)
 
 
@@ -555,12 +542,10 @@ Public Module SubSonicEnvDTE
             Dim currentCursor As Cursor = Cursor.Current
             Cursor.Current = Cursors.WaitCursor
             Try
-                Dim fileName As String = itemInfo.FileName
-                Dim host As SubSonicHost = New SubSonicHost(fileName)
+                Dim host As SubSonicHost = New SubSonicHost(itemInfo.FileName)
                 Dim units As Dictionary(Of String, System.CodeDom.CodeCompileUnit) = New Dictionary(Of String, System.CodeDom.CodeCompileUnit)()
-                Dim unit As System.CodeDom.CodeCompileUnit = host.SubSonic.GenerateSingleUnit(GetProjectLanguageType(itemInfo.Project))
                 ' The empty key tells GenerateDAL to name the file stem + project extension.
-                units.Add(String.Empty, unit)
+                units.Add(String.Empty, host.SubSonic.GenerateSingleUnit(GetProjectLanguageType(itemInfo.Project)))
                 GenerateDAL(itemInfo, units, Nothing)
 
 
@@ -727,8 +712,7 @@ Public Module SubSonicEnvDTE
 
         ElseIf (ex.Data.Count = 1) Then
             For Each de As DictionaryEntry In ex.Data
-                Dim subEx As Exception = CType(de.Value, Exception)
-                SubSonicEnvDTE.DisplayMessage(subEx)
+                SubSonicEnvDTE.DisplayMessage(CType(de.Value, Exception))
             Next
 
 
