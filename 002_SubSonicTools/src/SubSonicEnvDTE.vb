@@ -605,10 +605,10 @@ Public Module SubSonicEnvDTE
         Dim subSonicFiles As Dictionary(Of String, ProjectItem) = New Dictionary(Of String, ProjectItem)()
         ' With providerName Nothing, String.Concat treats it as empty and the mask is "stem.".
         ' With provider "Sql" and item "Northwind.abp" the mask is "Northwind.Sql".
-        Dim envDTEFileMask As String = String.Concat(Path.GetFileNameWithoutExtension(itemInfo.Name), ".", providerName)
+        Dim fileMask As String = String.Concat(Path.GetFileNameWithoutExtension(itemInfo.Name), ".", providerName)
         For Each projectItem As ProjectItem In itemInfo.RelatedProjectItems
             If ((String.Compare(projectItem.Name, itemInfo.Name, True) <> 0) AndAlso _
-             (projectItem.Name.StartsWith(envDTEFileMask, StringComparison.CurrentCultureIgnoreCase) And _
+             (projectItem.Name.StartsWith(fileMask, StringComparison.CurrentCultureIgnoreCase) And _
               projectItem.Name.EndsWith(fileExtension, StringComparison.CurrentCultureIgnoreCase))) Then
                 ' The key is the lower-cased full path (EnvDTE FileNames is 1-based), so later
                 ' lookups by generated path ignore case.
@@ -717,22 +717,22 @@ Public Module SubSonicEnvDTE
 
 
         Else
-            Dim str As String = Nothing
+            Dim failures As String = Nothing
             For Each de As DictionaryEntry In ex.Data
                 Dim subEx As Exception = CType(de.Value, Exception)
                 ' In VB, comparing to Nothing with = is also true for an empty string, so this
                 ' is true only for the first entry.
-                If (str = Nothing) Then
-                    str = String.Format("{0}[{1}]", de.Key.ToString(), subEx.Message)
+                If (failures = Nothing) Then
+                    failures = String.Format("{0}[{1}]", de.Key.ToString(), subEx.Message)
 
 
                 Else
-                    str = String.Format("{0}, {1}[{2}]", str, de.Key.ToString(), subEx.Message)
+                    failures = String.Format("{0}, {1}[{2}]", failures, de.Key.ToString(), subEx.Message)
                 End If
             Next
 
 
-            MessageBox.Show(String.Format("{0} ({1})", ex.Message, str), "SubSonic", MessageBoxButtons.OK, MessageBoxIcon.Information)
+            MessageBox.Show(String.Format("{0} ({1})", ex.Message, failures), "SubSonic", MessageBoxButtons.OK, MessageBoxIcon.Information)
         End If
 
 

@@ -47,7 +47,7 @@ Partial Public Class SubSonicAddIn
             commands.Add("Generate Single File", AddressOf OnGenerateSingleFile)
         End If
         If ((options And GenerationKinds.MultipleFiles) = GenerationKinds.MultipleFiles) Then
-            commands.Add("Generate Multiple Files", AddressOf OnGenerateMultipleFile)
+            commands.Add("Generate Multiple Files", AddressOf OnGenerateMultipleFiles)
         End If
         If ((options And GenerationKinds.FromSelection) = GenerationKinds.FromSelection) Then
             commands.Add("Generate From Selection", AddressOf OnGenerateFromSelection)

@@ -52,7 +52,7 @@ Partial Public Class SubSonicAddIn
         SubSonicEnvDTE.Create(_applicationObject.SelectedItems, GenerationKinds.FromSelection)
     End Sub
 
-    Private Sub OnGenerateMultipleFile(ByVal CommandBarControl As Object, ByRef Handled As Boolean, ByRef CancelDefault As Boolean)
+    Private Sub OnGenerateMultipleFiles(ByVal CommandBarControl As Object, ByRef Handled As Boolean, ByRef CancelDefault As Boolean)
         SubSonicEnvDTE.Create(_applicationObject.SelectedItems, GenerationKinds.MultipleFiles)
     End Sub
 
